@@ -494,7 +494,7 @@ Module ModuloComun
         Encripta = ""
         i = 1
         Do While Mid(pas, i, 1) <> ""
-            Encripta = Encripta & Str(Asc(Mid(pas, i, 1))).PadLeft(3)
+            Encripta = Encripta & CStr(Asc(Mid(pas, i, 1))).PadLeft(3)
             i = i + 1
         Loop
     End Function
