@@ -1,5 +1,5 @@
 Public Class Office
-    Private Const RutaRegistro As String = "SOFTWARE\\CalteTor\\"
+    Private Const RutaRegistro As String = "SOFTWARE\CalteTor\"
 
     Public Function BusAcPro(ByVal V As String) As Boolean
         Dim CProd As String
@@ -9,15 +9,15 @@ Public Class Office
         If Len(V) = 4 Then
             Dim RegistroLeido As Microsoft.Win32.RegistryKey
             Try
-                RegistroLeido = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(RutaRegistro & "Codes\\" & Encripta(V), True)
+                RegistroLeido = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(RutaRegistro & "Codes\" & Encripta(V), True)
                 If RegistroLeido Is Nothing Then
-                    RegistroLeido = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(RutaRegistro & "Codes\\" & Encripta(V))
+                    RegistroLeido = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(RutaRegistro & "Codes\" & Encripta(V))
                 End If
 
             Catch ex As Exception
-                RegistroLeido = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(RutaRegistro & "Codes\\" & Encripta(V), True)
+                RegistroLeido = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(RutaRegistro & "Codes\" & Encripta(V), True)
                 If RegistroLeido Is Nothing Then
-                    RegistroLeido = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(RutaRegistro & "Codes\\" & Encripta(V))
+                    RegistroLeido = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(RutaRegistro & "Codes\" & Encripta(V))
                 End If
             End Try
             CProd = ""
@@ -48,15 +48,15 @@ Public Class Office
             If ComAct(V, N, A, C) Then
                 Dim RegistroLeido As Microsoft.Win32.RegistryKey
                 Try
-                    RegistroLeido = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(RutaRegistro & "Codes\\" & Encripta(V), True)
+                    RegistroLeido = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(RutaRegistro & "Codes\" & Encripta(V), True)
                     If RegistroLeido Is Nothing Then
-                        RegistroLeido = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(RutaRegistro & "Codes\\" & Encripta(V))
+                        RegistroLeido = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(RutaRegistro & "Codes\" & Encripta(V))
                     End If
 
                 Catch ex As Exception
-                    RegistroLeido = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(RutaRegistro & "Codes\\" & Encripta(V), True)
+                    RegistroLeido = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(RutaRegistro & "Codes\" & Encripta(V), True)
                     If RegistroLeido Is Nothing Then
-                        RegistroLeido = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(RutaRegistro & "Codes\\" & Encripta(V))
+                        RegistroLeido = Microsoft.Win32.Registry.CurrentUser.CreateSubKey(RutaRegistro & "Codes\" & Encripta(V))
                     End If
                 End Try
 
