@@ -4,11 +4,11 @@ Module ModuloComun
     Private TablaActual As New DataSet
 
     Public Function Val2(ByRef Num As String) As Double
-        Dim Nombre As String
-        Nombre = Num
-        Nombre = Replace(Nombre, ".", "")
-        Nombre = Replace(Nombre, ",", ".")
-        Val2 = Val(Nombre)
+        Dim Texto As String
+        Texto = Num
+        Texto = Replace(Texto, ".", "")
+        Texto = Replace(Texto, ",", ".")
+        Val2 = Val(Texto)
     End Function
 
     Public Function SQLstr(ByVal txt As String) As String

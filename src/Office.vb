@@ -27,12 +27,12 @@ Public Class Office
 
             If Not RegistroLeido Is Nothing Then
                 CProd = Desencripta(CStr(RegistroLeido.GetValue("CPEvent", "")))
-                NAleatorio = Desencripta(CStr(RegistroLeido.GetValue("NLEvent", "")))
-                CLicencia = Desencripta(CStr(RegistroLeido.GetValue("CAEvent", "")))
-                CActivacion = Desencripta(CStr(RegistroLeido.GetValue("NAEvent", "")))
+                CLicencia = Desencripta(CStr(RegistroLeido.GetValue("NLEvent", "")))
+                CActivacion = Desencripta(CStr(RegistroLeido.GetValue("CAEvent", "")))
+                NAleatorio = Desencripta(CStr(RegistroLeido.GetValue("NAEvent", "")))
             End If
 
-            If CProd = V And ComAct(CProd, NAleatorio, CActivacion, CLicencia) = True Then
+            If CProd = V And ComAct(CProd, CLicencia, NAleatorio, CActivacion) = True Then
                 Return True
             Else
                 Return False
