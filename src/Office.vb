@@ -139,9 +139,9 @@ Public Class Office
         Dim Ncar As Integer
         Ncar = Num Mod 36
         If Ncar < 10 Then
-            Return CStr(Chr(Ncar + 48))
+            Return Chr(Ncar + 48)
         ElseIf Ncar >= 10 Then
-            Return CStr(Chr(Ncar + 65 - 10))
+            Return Chr(Ncar + 65 - 10)
         Else
             Return "0"
         End If
