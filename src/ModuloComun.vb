@@ -356,11 +356,8 @@ Module ModuloComun
                               Optional ByVal Ch As String = "0") _
             As String
 
-        Dim i As Integer
-
         RellenaCar = Cadena
 
-        i = Len(RellenaCar)
         Do While Len(RellenaCar) < Numero
             RellenaCar = Ch & RellenaCar
         Loop
