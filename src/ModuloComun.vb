@@ -84,7 +84,7 @@ Module ModuloComun
         NoPermitirCaracteres = NoPermitirCaracteres & Mid(Texto, Fin + 1)
 
         If Err.Number Then
-            MsgBox("[NoPermitirCaracteres] Hubo un error durante la operación : " & Chr(13) & Chr(10) & Err.Description, MsgBoxStyle.Critical)
+            MsgBox("[NoPermitirCaracteres] Hubo un error durante la operación : " & vbCrLf & Err.Description, MsgBoxStyle.Critical)
             Err.Clear()
         End If
 
@@ -134,7 +134,7 @@ Module ModuloComun
         PermitirCaracteres = PermitirCaracteres & Mid(Texto, Fin + 1)
 
         If Err.Number Then
-            MsgBox("[PermitirCaracteres] Hubo un error durante la operación : " & Chr(13) & Chr(10) & Err.Description, MsgBoxStyle.Critical)
+            MsgBox("[PermitirCaracteres] Hubo un error durante la operación : " & vbCrLf & Err.Description, MsgBoxStyle.Critical)
             Err.Clear()
         End If
 
@@ -321,7 +321,7 @@ Module ModuloComun
         Sem = False
 
         If Err.Number Then
-            MsgBox("[FormatoTextBox] Hubo un error durante la operación : " & Chr(13) & Chr(10) & Err.Description, MsgBoxStyle.Critical)
+            MsgBox("[FormatoTextBox] Hubo un error durante la operación : " & vbCrLf & Err.Description, MsgBoxStyle.Critical)
             Err.Clear()
         End If
 
@@ -344,7 +344,7 @@ Module ModuloComun
         Next
 
         If Err.Number Then
-            MsgBox("[BuscaCaracter] Hubo un error durante la operación : " & Chr(13) & Chr(10) & Err.Description, MsgBoxStyle.Critical)
+            MsgBox("[BuscaCaracter] Hubo un error durante la operación : " & vbCrLf & Err.Description, MsgBoxStyle.Critical)
             Err.Clear()
         End If
 
